@@ -54,9 +54,9 @@ Public Class clsDateien
         Dim Abbrechen As Boolean = False
         For Each Datei As String In Dateien
             ' Strips the source prefix to get the path relative to Quelle, so Quelle works with or
-            ' without a trailing backslash. Example: Quelle "C:\A\" and Datei "C:\A\x\y.txt" give
-            ' "x\y.txt".
-            Dim Relativ As String = Datei.Substring(Quelle.TrimEnd("\"c).Length).TrimStart("\"c)
+            ' without a trailing separator ("\" or "/"). Example: Quelle "C:\A\" and Datei
+            ' "C:\A\x\y.txt" give "x\y.txt"; Quelle "/a" and Datei "/a/x/y.txt" give "x/y.txt".
+            Dim Relativ As String = Datei.Substring(Quelle.TrimEnd("\"c, "/"c).Length).TrimStart("\"c, "/"c)
             Dim Zieldatei As String = Path.Combine(Ziel, Relativ)
             Dim ZielOrdner As String = Path.GetDirectoryName(Zieldatei)
             If Directory.Exists(ZielOrdner) = False Then Directory.CreateDirectory(ZielOrdner)
@@ -94,10 +94,10 @@ Public Class clsDateien
     Public Shared Function OrdnerUeberschneidenSich(Ordner1 As String, Ordner2 As String) As Boolean
         Try
             If Ordner1.Trim = "" OrElse Ordner2.Trim = "" Then Return False
-            ' The appended backslash keeps "C:\Daten" from matching "C:\Daten2", because
-            ' "C:\Daten\" is not a prefix of "C:\Daten2\".
-            Dim Pfad1 As String = Path.GetFullPath(Ordner1).TrimEnd("\"c) & "\"
-            Dim Pfad2 As String = Path.GetFullPath(Ordner2).TrimEnd("\"c) & "\"
+            ' The appended separator keeps "C:\Daten" from matching "C:\Daten2", because
+            ' "C:\Daten\" is not a prefix of "C:\Daten2\" (on Linux "/" stands for "\").
+            Dim Pfad1 As String = Path.GetFullPath(Ordner1).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
+            Dim Pfad2 As String = Path.GetFullPath(Ordner2).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
             If Pfad1.StartsWith(Pfad2, StringComparison.OrdinalIgnoreCase) Then Return True
             If Pfad2.StartsWith(Pfad1, StringComparison.OrdinalIgnoreCase) Then Return True
             Return False

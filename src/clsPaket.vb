@@ -205,7 +205,7 @@ Public Class clsPaket
         ' The trailing separator keeps a sibling folder with the same prefix, such as "Paket2"
         ' next to "Paket", from passing. Case is ignored, as in Windows paths. An empty Ordner
         ' resolves against the current directory.
-        Dim basis As String = IO.Path.TrimEndingDirectorySeparator(IO.Path.GetFullPath(If(Ordner = "", ".", Ordner))) & IO.Path.DirectorySeparatorChar
+        Dim basis As String = IO.Path.GetFullPath(If(Ordner = "", ".", Ordner)).TrimEnd(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
         Dim ziel As String = IO.Path.GetFullPath(IO.Path.Combine(If(Ordner = "", ".", Ordner), Relativ))
         Return ziel.StartsWith(basis, StringComparison.OrdinalIgnoreCase)
     End Function

@@ -1,0 +1,65 @@
+Public Class PaketTests
+    Implements IDisposable
+
+    Private ReadOnly _Ordner As String = Path.Combine(Path.GetTempPath(), "Paket_" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_Ordner)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_Ordner, True)
+    End Sub
+
+    Private Sub ManifestSchreiben(ParamArray Dateinamen As String())
+        Dim Paket As New clsPaket With {.Ordner = _Ordner}
+        For Each Dateiname As String In Dateinamen
+            Paket.Eintraege.Add(New clsPaket.clsEintrag With {.Name = "A", .Dateiname = Dateiname})
+        Next
+        Paket.Speichern()
+    End Sub
+
+    <Fact>
+    Public Sub GespeichertesManifestWirdWiederGelesen()
+        Dim Paket As New clsPaket With {.Ordner = _Ordner, .Rechner = "ALT", .Zeitpunkt = New Date(2026, 3, 1, 10, 20, 30),
+                                        .SqlServerVersion = "16.0.1000.6", .DokumenteGesichert = False}
+        Paket.Eintraege.Add(New clsPaket.clsEintrag With {.Name = "Home", .Dateiname = "Home.bak",
+                                                          .GroesseMB = 12.5, .AnzahlBeobachtungen = 42,
+                                                          .PicturePathQuelle = "C:\Bilder", .DokumenteOrdner = "Dokumente\1"})
+        Paket.Speichern()
+
+        Dim Gelesen As New clsPaket, Fehler As String = Nothing
+        Assert.True(Gelesen.Laden(_Ordner, Fehler), Fehler)
+        Assert.Equal("ALT", Gelesen.Rechner)
+        Assert.Equal(Paket.Zeitpunkt, Gelesen.Zeitpunkt)
+        Assert.Equal("16.0.1000.6", Gelesen.SqlServerVersion)
+        Assert.False(Gelesen.DokumenteGesichert)
+        Dim Eintrag = Assert.Single(Gelesen.Eintraege)
+        Assert.Equal("Home", Eintrag.Name)
+        Assert.Equal(12.5, Eintrag.GroesseMB)
+        Assert.Equal(42, Eintrag.AnzahlBeobachtungen)
+        Assert.Equal("C:\Bilder", Eintrag.PicturePathQuelle)
+        Assert.Equal(Path.Combine(_Ordner, "Dokumente\1"), Gelesen.DokumentePfad(Eintrag))
+    End Sub
+
+    <Fact>
+    Public Sub LadenMeldetFehlendesUndFehlerhaftesManifest()
+        Dim Paket As New clsPaket, Fehler As String = Nothing
+        Assert.False(Paket.Laden(_Ordner, Fehler))
+        Assert.Contains("keine Datei ""Umzugspaket.xml"" gefunden", Fehler)
+
+        ManifestSchreiben("A.bak", "../A.bak")
+        Assert.False(Paket.Laden(_Ordner, Fehler))
+        Assert.Contains("außerhalb des Paketordners", Fehler)
+        Assert.Empty(Paket.Eintraege)
+
+        ManifestSchreiben()
+        Assert.False(Paket.Laden(_Ordner, Fehler))
+        Assert.Equal("Das Paket enthält keine Datenbanken.", Fehler)
+
+        File.WriteAllText(Path.Combine(_Ordner, clsPaket.ManifestDateiname), "<Umzugspaket")
+        Assert.False(Paket.Laden(_Ordner, Fehler))
+        Assert.Contains("konnte nicht gelesen werden", Fehler)
+    End Sub
+
+End Class
