@@ -52,27 +52,26 @@ Public Class frmAssistent
   ''' <remarks>Die Symbole müssen als Manifestressource eingebettet sein.</remarks>
   ''' </summary>
   Private Sub SymboleSetzen()
-    'Programmsymbol und Titelbild aus der Ressource lesen. Der Datenstrom wird
-    'einmal offen gehalten, weil das Icon in mehreren Größen gelesen wird.
+    'Programmsymbol und Titelbild aus der Ressource lesen. Das Icon wird einmal
+    'gelesen und in mehreren Größen verwendet (Mono schließt den Datenstrom beim Lesen).
     Using Stream As Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream(SymbolRessource)
 
       ' If the resource is missing, the whole method ends here, so the title image layout, its
       ' width and the four button images are not set either.
       If Stream Is Nothing Then Exit Sub
+      Dim Symbol As New Icon(Stream)
 
       'Programmsymbol für die Fensterkopfzeile.
-      Me.Icon = New Icon(Stream, New Size(32, 32))
+      Me.Icon = New Icon(Symbol, New Size(32, 32))
 
       'Großes Icon als durchsichtiges Titelbild. Die Breite entspricht dem
       'Seitenrand des Assistenten.
-      Stream.Position = 0
-      Using icon As New Icon(Stream, New Size(128, 128))
+      Using icon As New Icon(Symbol, New Size(128, 128))
         wizard.Image = TitelbildErzeugen(icon.ToBitmap)
       End Using
 
       'Mittleres Icon im Kopf der Assistentenseiten.
-      Stream.Position = 0
-      Using icon As New Icon(Stream, New Size(64, 64))
+      Using icon As New Icon(Symbol, New Size(64, 64))
         wizard.HeaderImage = icon.ToBitmap
       End Using
     End Using

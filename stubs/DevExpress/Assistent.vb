@@ -171,7 +171,7 @@ Namespace DevExpress.XtraWizard
     Private Const LeisteHoehe = 46
 
     Private ReadOnly pnlBild As New Panel
-    Private ReadOnly picKopf As New PictureBox With {.SizeMode = PictureBoxSizeMode.Zoom}
+    Private ReadOnly picKopf As New PictureBox With {.SizeMode = PictureBoxSizeMode.Zoom, .BackColor = Color.White}
     Private ReadOnly lblTitel As New Label
     Private ReadOnly lblText As New Label
     Private ReadOnly lblWeiterText As New Label
