@@ -307,7 +307,7 @@ Namespace DevExpress.XtraWizard
       btnZurueck.SetBounds(btnWeiter.Left - 4 - 88, Leiste + 10, 88, 26)
       btnZurueck.Enabled = Seite.AllowBack AndAlso Pages.IndexOf(Seite) > 0
       btnWeiter.Text = If(Seite.AllowFinish, FinishText, NextText)
-      btnWeiter.Enabled = If(Seite.AllowFinish, True, Seite.AllowNext)
+      btnWeiter.Enabled = Seite.AllowFinish OrElse Seite.AllowNext
       btnAbbrechen.Enabled = Seite.AllowCancel
 
       Dim Aussen = TryCast(Seite, WelcomeWizardPage)
