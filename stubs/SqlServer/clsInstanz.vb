@@ -103,7 +103,7 @@ Public Class clsInstanz
             If Konto Is Nothing OrElse If(Konto.Length > 1, Konto(1), "") <> Kennwort Then
                 Throw New clsSqlFehler(18456, 14, "Login failed for user '" & Anmeldename & "'.")
             End If
-            Dim Name = Betreten(Sitzung, If(String.IsNullOrEmpty(Datenbank), "master", Datenbank), True)
+            Dim Name = Betreten(Sitzung, If(String.IsNullOrEmpty(Datenbank), "master", Datenbank))
             Sitzung.Anmeldename = Konto(0)
             Sitzung.Datenbank = Name
             Sitzung.AnmeldeDatenbank = Name
@@ -315,12 +315,6 @@ Public Class clsInstanz
             Return New clsAntwort
         End If
 
-        M = Passt(T, "USE {N};?")
-        If M.Success Then
-            Sitzung.Datenbank = Betreten(Sitzung, Entmaskieren(M.Groups(1).Value, "]"), False)
-            Return New clsAntwort
-        End If
-
         Throw New clsSqlFehler(102, 15, "Incorrect syntax near '" & T.Split(" "c)(0) & "'.")
     End Function
 
@@ -355,14 +349,13 @@ Public Class clsInstanz
         Db.TabellenSchreiben(Inhalt)
     End Sub
 
-    ''' <summary>The canonical name of a database the session may enter; else 4060 at login or 911,
-    ''' or 924 while another session holds it in SINGLE_USER mode.</summary>
-    Private Function Betreten(Sitzung As clsSitzung, Name As String, BeiAnmeldung As Boolean) As String
+    ''' <summary>The canonical name of a database a login may enter; else 4060, or 924 while another
+    ''' session holds it in SINGLE_USER mode.</summary>
+    Private Function Betreten(Sitzung As clsSitzung, Name As String) As String
         Dim Gefunden = DatenbankName(Name)
-        If Gefunden Is Nothing AndAlso BeiAnmeldung Then
+        If Gefunden Is Nothing Then
             Throw New clsSqlFehler(4060, 11, "Cannot open database """ & Name & """ requested by the login. The login failed.")
         End If
-        If Gefunden Is Nothing Then Throw Fehlt(Name)
         Dim Inhaber As clsSitzung = Nothing
         ' A SINGLE_USER database whose owner is gone is open to the first one who comes.
         If _Einzelbenutzer.TryGetValue(Gefunden, Inhaber) AndAlso Inhaber IsNot Sitzung AndAlso
