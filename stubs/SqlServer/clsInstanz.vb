@@ -244,8 +244,9 @@ Public Class clsInstanz
 
         M = Passt(T, "BACKUP DATABASE {N} TO DISK = @Datei WITH INIT, FORMAT, DESCRIPTION = @Beschreibung")
         If M.Success Then
-            Dim Quelle = Datenbank(Entmaskieren(M.Groups(1).Value, "]"))
-            If Quelle Is Nothing Then Throw Fehlt(Entmaskieren(M.Groups(1).Value, "]"))
+            Dim Name = Entmaskieren(M.Groups(1).Value, "]")
+            Dim Quelle = Datenbank(Name)
+            If Quelle Is Nothing Then Throw New clsSqlFehler(911, 16, "Database '" & Name & "' does not exist. Make sure that the name is entered correctly.")
             clsSicherung.Schreiben(Quelle, CStr(Wert(P, "@Datei")), CStr(Wert(P, "@Beschreibung")))
             Return New clsAntwort
         End If
@@ -363,10 +364,6 @@ Public Class clsInstanz
             Throw New clsSqlFehler(924, 14, "Database '" & Gefunden & "' is already open and can only have one user at a time.")
         End If
         Return Gefunden
-    End Function
-
-    Private Function Fehlt(Name As String) As clsSqlFehler
-        Return New clsSqlFehler(911, 16, "Database '" & Name & "' does not exist. Make sure that the name is entered correctly.")
     End Function
 
     Private Function Datenbanken() As List(Of clsDatenbank)
