@@ -54,12 +54,12 @@ Public Class frmAssistent
   Private Sub SymboleSetzen()
     'Programmsymbol und Titelbild aus der Ressource lesen. Das Icon wird einmal
     'gelesen und in mehreren Größen verwendet (Mono schließt den Datenstrom beim Lesen).
-    Using Stream As Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream(SymbolRessource)
+    Using Stream As Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream(SymbolRessource),
+          Symbol As Icon = If(Stream Is Nothing, Nothing, New Icon(Stream))
 
       ' If the resource is missing, the whole method ends here, so the title image layout, its
       ' width and the four button images are not set either.
       If Stream Is Nothing Then Exit Sub
-      Dim Symbol As New Icon(Stream)
 
       'Programmsymbol für die Fensterkopfzeile.
       Me.Icon = New Icon(Symbol, New Size(32, 32))

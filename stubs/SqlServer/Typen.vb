@@ -1,11 +1,10 @@
 ' Stand-in SQL Server (stubs/SqlServer): types shared by the TDS layer (clsTds*) and the instance
 ' that runs the statements (clsInstanz). Not part of the program; see README.
 
-''' <summary>The column types the stand-in sends: nvarchar, int, bigint, float, datetime.</summary>
+''' <summary>The column types the stand-in sends: nvarchar, int, float, datetime.</summary>
 Public Enum eSpaltentyp
     Text
     Ganzzahl
-    GrosseGanzzahl
     Gleitkomma
     Datum
 End Enum
@@ -51,10 +50,8 @@ End Class
 Public Class clsSitzung
     Public Property Id As Integer
     Public Property Anmeldename As String = ""
-    ''' <summary>The database the session is in now (ENVCHANGE after login).</summary>
+    ''' <summary>The database of the login (ENVCHANGE after login).</summary>
     Public Property Datenbank As String = "master"
-    ''' <summary>The database of the login; a pooled connection's reset returns to it.</summary>
-    Public Property AnmeldeDatenbank As String = "master"
     Public Property Rechnername As String = ""
     Public Property Programmname As String = ""
     Public Property ProzessId As Integer

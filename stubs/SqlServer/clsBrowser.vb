@@ -26,8 +26,8 @@ Public Class clsBrowser
         Next
     End Sub
 
-    ''' <summary>CLNT_BCAST_EX (2) and CLNT_UCAST_EX (3) get the instance; CLNT_UCAST_INST (4) only
-    ''' when it names this instance. The answer is SVR_RESP (5), its length, then the text.</summary>
+    ''' <summary>CLNT_UCAST_INST (4), the request the client sends, gets the instance when it names
+    ''' this one. The answer is SVR_RESP (5), its length, then the text.</summary>
     Private Shared Sub Beantworten(Udp As UdpClient, Instanzname As String, Antwort As String)
         Do
             Dim Absender As IPEndPoint = Nothing
@@ -37,15 +37,8 @@ Public Class clsBrowser
             Catch Ex As SocketException
                 Continue Do   ' e.g. ICMP port unreachable of an earlier answer
             End Try
-            If Anfrage.Length = 0 Then Continue Do
-            Select Case Anfrage(0)
-                Case 2, 3
-                Case 4
-                    Dim Name = Encoding.ASCII.GetString(Anfrage, 1, Anfrage.Length - 1).TrimEnd(Chr(0))
-                    If Not Name.Equals(Instanzname, StringComparison.OrdinalIgnoreCase) Then Continue Do
-                Case Else
-                    Continue Do
-            End Select
+            If Anfrage.Length = 0 OrElse Anfrage(0) <> 4 OrElse Not Encoding.ASCII.GetString(Anfrage, 1, Anfrage.Length - 1).
+                TrimEnd(Chr(0)).Equals(Instanzname, StringComparison.OrdinalIgnoreCase) Then Continue Do
             Dim Text = Encoding.ASCII.GetBytes(Antwort)
             Dim Paket(Text.Length + 2) As Byte
             Paket(0) = 5

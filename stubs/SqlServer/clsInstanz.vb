@@ -106,7 +106,6 @@ Public Class clsInstanz
             Dim Name = Betreten(Sitzung, If(String.IsNullOrEmpty(Datenbank), "master", Datenbank))
             Sitzung.Anmeldename = Konto(0)
             Sitzung.Datenbank = Name
-            Sitzung.AnmeldeDatenbank = Name
             If Not _Sitzungen.Contains(Sitzung) Then _Sitzungen.Add(Sitzung)
         End SyncLock
     End Sub
@@ -235,10 +234,10 @@ Public Class clsInstanz
             Return Antwort
         End If
 
-        M = Passt(T, "IF EXISTS \(SELECT 1 FROM sys\.database_principals WHERE name = @Benutzer AND type = 'S'\) ALTER USER {N} WITH LOGIN = {N}; " &
-                     "ELSE CREATE USER {N} FOR LOGIN {N}; IF IS_ROLEMEMBER\('db_owner', @Benutzer\) = 0 ALTER ROLE db_owner ADD MEMBER {N};")
-        If M.Success Then
-            Benutzereinrichten(Db, Tabellen(), CStr(Wert(P, "@Benutzer")), (From I In Enumerable.Range(1, 5) Select Entmaskieren(M.Groups(I).Value, "]")).ToArray)
+        ' The user and its login have the name of @Benutzer.
+        If Passt(T, "IF EXISTS \(SELECT 1 FROM sys\.database_principals WHERE name = @Benutzer AND type = 'S'\) ALTER USER {N} WITH LOGIN = \[\1\]; " &
+                    "ELSE CREATE USER \[\1\] FOR LOGIN \[\1\]; IF IS_ROLEMEMBER\('db_owner', @Benutzer\) = 0 ALTER ROLE db_owner ADD MEMBER \[\1\];").Success Then
+            Benutzereinrichten(Db, Tabellen(), CStr(Wert(P, "@Benutzer")))
             Return New clsAntwort
         End If
 
@@ -256,8 +255,8 @@ Public Class clsInstanz
             Dim Pruefen = Gleich(M.Groups(1).Value, "VERIFYONLY")
             Dim Sicherung = clsSicherung.Lesen(CStr(Wert(P, "@Datei")), If(Pruefen, "VERIFY DATABASE", "RESTORE FILELIST"))
             If Pruefen Then Return New clsAntwort
-            Return Ergebnis("LogicalName,PhysicalName,Type,Size", {eSpaltentyp.Text, eSpaltentyp.Text, eSpaltentyp.Text, eSpaltentyp.GrosseGanzzahl},
-                From D In Sicherung.Dateien Select New Object() {D.Logisch, D.Pfad, D.Typ, CLng(D.Inhalt.Length)})
+            Return Ergebnis("LogicalName,Type", {eSpaltentyp.Text, eSpaltentyp.Text},
+                From D In Sicherung.Dateien Select New Object() {D.Logisch, D.Typ})
         End If
 
         M = Passt(T, "ALTER DATABASE {N} SET (SINGLE_USER WITH ROLLBACK IMMEDIATE|MULTI_USER)")
@@ -284,14 +283,8 @@ Public Class clsInstanz
             Dim Ziel = Entmaskieren(M.Groups(1).Value, "]")
             Dim Sicherung = clsSicherung.Lesen(CStr(Wert(P, "@Datei")), "RESTORE DATABASE")
             Dim Alt = Datenbank(Ziel)
-            If Alt IsNot Nothing Then
-                If Gleich(Sitzung.Datenbank, Alt.Name) Then
-                    Throw New clsSqlFehler(3102, 16, "RESTORE cannot process database '" & Alt.Name & "' because it is in use by this session. " &
-                                           "It is recommended that the master database be used when performing this operation.")
-                End If
-                If InDatenbank(Alt.Name, Sitzung).Count > 0 Then
-                    Throw New clsSqlFehler(3101, 16, "Exclusive access could not be obtained because the database is in use.")
-                End If
+            If Alt IsNot Nothing AndAlso InDatenbank(Alt.Name, Sitzung).Count > 0 Then
+                Throw New clsSqlFehler(3101, 16, "Exclusive access could not be obtained because the database is in use.")
             End If
             ' Each MOVE names a logical file of the backup and its new place.
             For Each Verschiebung As Match In Regex.Matches(M.Groups(2).Value, "MOVE " & L & " TO " & L)
@@ -319,34 +312,21 @@ Public Class clsInstanz
         Throw New clsSqlFehler(102, 15, "Incorrect syntax near '" & T.Split(" "c)(0) & "'.")
     End Function
 
-    ''' <summary>The batch of clsSqlServer.BenutzerReparieren; Namen are the five bracketed names
-    ''' in the order of the batch.</summary>
-    Private Sub Benutzereinrichten(Db As clsDatenbank, Inhalt As Dictionary(Of String, List(Of String)), Benutzer As String, Namen As String())
-        If Db Is Nothing Then Throw New clsSqlFehler(15247, 16, "User does not have permission to perform this action.")
+    ''' <summary>The batch of clsSqlServer.BenutzerReparieren: the user Benutzer is created where
+    ''' it is missing, tied to the login of that name and made a member of db_owner.</summary>
+    Private Sub Benutzereinrichten(Db As clsDatenbank, Inhalt As Dictionary(Of String, List(Of String)), Benutzer As String)
+        If Anmeldung(Benutzer) Is Nothing Then Throw New clsSqlFehler(15007, 16, "'" & Benutzer & "' is not a valid login or you do not have permission.")
         If Not Inhalt.ContainsKey("Benutzer") Then Inhalt("Benutzer") = New List(Of String)
         Dim Zeilen = Inhalt("Benutzer")
-        Dim Suchen = Function(Name As String) Zeilen.FindIndex(Function(Z) Gleich(Z.Split(";"c)(0), Name))
-        Dim Teile = Function(I As Integer) (Zeilen(I) & ";;").Split(";"c)
-        Dim Login = Function(Name As String)
-                        If Anmeldung(Name) Is Nothing Then Throw New clsSqlFehler(15007, 16, "'" & Name & "' is not a valid login or you do not have permission.")
-                        Return Anmeldung(Name)(0)
-                    End Function
-        If Suchen(Benutzer) >= 0 Then
-            Dim I = Suchen(Namen(0))
-            If I < 0 Then Throw New clsSqlFehler(15151, 16, "Cannot alter the user '" & Namen(0) & "', because it does not exist or you do not have permission.")
-            Zeilen(I) = Teile(I)(0) & ";" & Login(Namen(1)) & ";" & Teile(I)(2)
-        Else
-            If Suchen(Namen(2)) >= 0 Then Throw New clsSqlFehler(15023, 16, "User, group, or role '" & Namen(2) & "' already exists in the current database.")
-            Zeilen.Add(Namen(2) & ";" & Login(Namen(3)) & ";")
+        Dim I = Zeilen.FindIndex(Function(Z) Gleich(Z.Split(";"c)(0), Benutzer))
+        If I < 0 Then
+            Zeilen.Add(Benutzer)
+            I = Zeilen.Count - 1
         End If
-        ' IS_ROLEMEMBER is NULL, not 0, for an unknown user.
-        Dim J = Suchen(Benutzer)
-        If J >= 0 AndAlso Not Teile(J)(2).Split(","c).Any(Function(R) Gleich(R.Trim, "db_owner")) Then
-            Dim K = Suchen(Namen(4))
-            If K < 0 Then Throw New clsSqlFehler(15151, 16, "Cannot add the principal '" & Namen(4) & "', because it does not exist or you do not have permission.")
-            Dim Rollen = Teile(K)(2).Trim
-            Zeilen(K) = Teile(K)(0) & ";" & Teile(K)(1) & ";" & If(Rollen = "", "", Rollen & ",") & "db_owner"
-        End If
+        Dim Teile = (Zeilen(I) & ";;").Split(";"c)
+        Dim Rollen = Teile(2).Trim
+        If Not Rollen.Split(","c).Any(Function(R) Gleich(R.Trim, "db_owner")) Then Rollen = If(Rollen = "", "", Rollen & ",") & "db_owner"
+        Zeilen(I) = Teile(0) & ";" & Anmeldung(Benutzer)(0) & ";" & Rollen
         Db.TabellenSchreiben(Inhalt)
     End Sub
 

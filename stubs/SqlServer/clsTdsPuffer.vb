@@ -95,16 +95,6 @@ Public Class clsTdsLeser
         Return BitConverter.ToInt32(Daten, Pos - 4)
     End Function
 
-    Public Function I64() As Long
-        Pos += 8
-        Return BitConverter.ToInt64(Daten, Pos - 8)
-    End Function
-
-    Public Function F64() As Double
-        Pos += 8
-        Return BitConverter.ToDouble(Daten, Pos - 8)
-    End Function
-
     Public Function Bytes(Anzahl As Integer) As Byte()
         Dim Teil(Anzahl - 1) As Byte
         Buffer.BlockCopy(Daten, Pos, Teil, 0, Anzahl)

@@ -11,7 +11,7 @@ Public Class clsTdsVerbindung
     ' Packet types (MS-TDS 2.2.3.1.1) and the status bits of a packet header.
     Private Const PaketBatch As Byte = 1, PaketRpc As Byte = 3, PaketAntwort As Byte = 4
     Private Const PaketLogin7 As Byte = &H10, PaketPrelogin As Byte = &H12
-    Private Const StatusEnde As Byte = 1, StatusReset As Byte = 8, StatusResetOhneTran As Byte = &H10
+    Private Const StatusEnde As Byte = 1
     ' DONE status bits and the CurCmd of a SELECT.
     Private Const DoneMehr As Integer = 1, DoneFehler As Integer = 2, DoneAnzahl As Integer = &H10
     Private Const BefehlSelect As Integer = &HC1
@@ -47,14 +47,9 @@ Public Class clsTdsVerbindung
     Public Sub Bedienen()
         Try
             Do
-                Dim Typ As Byte, Status As Byte
-                Dim Daten = NachrichtLesen(Typ, Status)
+                Dim Typ As Byte
+                Dim Daten = NachrichtLesen(Typ)
                 If Daten Is Nothing Then Exit Do
-
-                ' A pooled connection's first request after reuse carries the reset bit.
-                If (Status And (StatusReset Or StatusResetOhneTran)) <> 0 Then
-                    Sitzung.Datenbank = Sitzung.AnmeldeDatenbank
-                End If
 
                 Select Case Typ
                     Case PaketPrelogin
@@ -95,16 +90,13 @@ Public Class clsTdsVerbindung
     ' ---------- Packets ----------
 
     ''' <summary>Reads the packets of one message up to the one with the end bit; Nothing at the end
-    ''' of the connection. Status is the status byte of the first packet.</summary>
-    Private Function NachrichtLesen(ByRef Typ As Byte, ByRef Status As Byte) As Byte()
+    ''' of the connection.</summary>
+    Private Function NachrichtLesen(ByRef Typ As Byte) As Byte()
         Dim Nachricht As New MemoryStream
         Dim Kopf(7) As Byte
-        Dim Erstes = True
         Do
             If Not Lesen(Kopf, 8) Then Return Nothing
             Typ = Kopf(0)
-            If Erstes Then Status = Kopf(1)
-            Erstes = False
             Dim Laenge = Kopf(2) * 256 + Kopf(3) - 8
             Dim Teil(Laenge - 1) As Byte
             If Not Lesen(Teil, Laenge) Then Return Nothing
@@ -246,16 +238,7 @@ Public Class clsTdsVerbindung
     ''' <summary>RPC (MS-TDS 2.2.6.6) of sp_executesql: statement, parameter list, named parameters.</summary>
     Private Sub RpcAusfuehren(L As clsTdsLeser)
         L.Pos = L.I32()   ' ALL_HEADERS
-        Dim NamensLaenge = L.U16()
-        Dim Prozedur = If(NamensLaenge = &HFFFF, If(L.U16() = 10, "sp_executesql", "?"), L.Text(NamensLaenge))
-        L.U16()   ' OptionFlags
-        If Not Prozedur.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-            Dim P As New clsTdsPuffer
-            Fehler(P, 2812, 16, "Could not find stored procedure '" & Prozedur & "'.")
-            Done(P, TokenDoneProc, DoneFehler, 0, 0)
-            Senden(P.Daten)
-            Return
-        End If
+        L.Pos += 6        ' &HFFFF and ProcID 10 (sp_executesql, the only RPC the client sends), OptionFlags
 
         Dim Sql = ""
         Dim Parameter As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
@@ -274,47 +257,19 @@ Public Class clsTdsVerbindung
         Ausfuehren(Sql, Parameter, True)
     End Sub
 
-    ''' <summary>TYPE_INFO and value of one RPC parameter, for the types AddWithValue sends.</summary>
+    ''' <summary>TYPE_INFO and value of one RPC parameter, for the types AddWithValue sends:
+    ''' int (INTN) and nvarchar.</summary>
     Private Function WertLesen(L As clsTdsLeser) As Object
         Dim Typ = L.B()
         Select Case Typ
-            Case &H26, &H6D, &H6F   ' INTN, FLTN, DATETIMN
-                L.B()
-                Dim Laenge = L.B()
-                If Laenge = 0 Then Return DBNull.Value
-                If Typ = &H6D Then Return L.F64()
-                If Typ = &H6F Then
-                    Dim Tage = L.I32()
-                    Return Tag0.AddDays(Tage).AddTicks(CLng(Math.Round(CUInt(L.I32()) * 10000000.0 / 300)))
-                End If
-                Select Case Laenge
-                    Case 1 : Return L.B()
-                    Case 2 : Return CShort(L.U16())
-                    Case 4 : Return L.I32()
-                    Case Else : Return L.I64()
-                End Select
+            Case &H26   ' INTN
+                L.Pos += 2   ' maximum length and length, both 4
+                Return L.I32()
 
-            Case &HE7   ' NVARCHAR, PLP when the maximum length is 0xFFFF (nvarchar(max))
-                Dim MaxLaenge = L.U16()
-                L.Bytes(5)
-                If MaxLaenge <> &HFFFF Then
-                    Dim Laenge = L.U16()
-                    Return If(Laenge = &HFFFF, DBNull.Value, CObj(L.Text(Laenge \ 2)))
-                End If
-                If L.I64() = -1 Then Return DBNull.Value
-                Dim Text As New StringBuilder
-                Do
-                    Dim Stueck = L.I32()
-                    If Stueck = 0 Then Exit Do
-                    Text.Append(L.Text(Stueck \ 2))
-                Loop
-                Return Text.ToString
-
-            Case &H63   ' NTEXT (long statements and parameter lists)
-                L.I32()
-                L.Bytes(5)
-                Dim Laenge = L.I32()
-                Return If(Laenge = -1, DBNull.Value, CObj(L.Text(Laenge \ 2)))
+            Case &HE7   ' NVARCHAR
+                L.Pos += 7   ' maximum length and collation
+                Dim Laenge = L.U16()
+                Return If(Laenge = &HFFFF, DBNull.Value, CObj(L.Text(Laenge \ 2)))
 
             Case Else
                 Throw New clsSqlFehler(8016, 16, "The stand-in does not support parameter type 0x" & Typ.ToString("X2") & ".")
@@ -325,10 +280,8 @@ Public Class clsTdsVerbindung
     Private Sub Ausfuehren(Sql As String, Parameter As Dictionary(Of String, Object), Rpc As Boolean)
         Dim P As New clsTdsPuffer
         Dim Ende = If(Rpc, TokenDoneProc, TokenDone)
-        Dim Vorher = Sitzung.Datenbank
         Try
             Dim Antwort = Instanz.Ausfuehren(Sitzung, Sql, Parameter)
-            If Sitzung.Datenbank <> Vorher Then UmgebungAendern(P, 1, Sitzung.Datenbank, Vorher)
             For Each Menge In Antwort.Mengen
                 MengeSchreiben(P, Menge)
                 Done(P, If(Rpc, TokenDoneInProc, TokenDone), DoneMehr Or DoneAnzahl, BefehlSelect, Menge.Zeilen.Count)
@@ -388,11 +341,9 @@ Public Class clsTdsVerbindung
         P.LaengeSetzen(Beginn)
     End Sub
 
-    ''' <summary>COLMETADATA and ROW tokens of one result set. A text column with a value longer
-    ''' than 4000 characters is sent as nvarchar(max) with PLP values.</summary>
+    ''' <summary>COLMETADATA and ROW tokens of one result set.</summary>
     Private Sub MengeSchreiben(P As clsTdsPuffer, Menge As clsErgebnismenge)
         Dim Anzahl = Menge.Spalten.Count
-        Dim Lang(Anzahl - 1) As Boolean
         P.B(&H81)
         P.U16(Anzahl)
         For I = 0 To Anzahl - 1
@@ -400,13 +351,10 @@ Public Class clsTdsVerbindung
             P.U16(1)   ' Flags: nullable
             Select Case Menge.Spalten(I).Typ
                 Case eSpaltentyp.Text
-                    Dim S = I
-                    Lang(I) = Menge.Zeilen.Any(Function(Z) Not IstNull(Z(S)) AndAlso Textwert(Z(S)).Length > 4000)
                     P.B(&HE7)
-                    P.U16(If(Lang(I), &HFFFF, 8000))
+                    P.U16(8000)
                     P.Bytes(Kollation)
                 Case eSpaltentyp.Ganzzahl : P.B(&H26) : P.B(4)
-                Case eSpaltentyp.GrosseGanzzahl : P.B(&H26) : P.B(8)
                 Case eSpaltentyp.Gleitkomma : P.B(&H6D) : P.B(8)
                 Case eSpaltentyp.Datum : P.B(&H6F) : P.B(8)
             End Select
@@ -420,17 +368,9 @@ Public Class clsTdsVerbindung
                 Dim Null = IstNull(Wert)
                 Select Case Menge.Spalten(I).Typ
                     Case eSpaltentyp.Text
-                        Dim Bytes = If(Null, Nothing, Encoding.Unicode.GetBytes(Textwert(Wert)))
-                        If Not Lang(I) Then
-                            P.U16(If(Null, &HFFFF, Bytes.Length))
-                            If Not Null Then P.Bytes(Bytes)
-                        ElseIf Null Then
-                            P.I64(-1)
-                        Else
-                            P.I64(Bytes.Length)
-                            If Bytes.Length > 0 Then P.I32(Bytes.Length) : P.Bytes(Bytes)
-                            P.I32(0)
-                        End If
+                        Dim Bytes = If(Null, Nothing, Encoding.Unicode.GetBytes(Convert.ToString(Wert, CultureInfo.InvariantCulture)))
+                        P.U16(If(Null, &HFFFF, Bytes.Length))
+                        If Not Null Then P.Bytes(Bytes)
                     Case Else
                         If Null Then
                             P.B(0)
@@ -438,7 +378,6 @@ Public Class clsTdsVerbindung
                         End If
                         Select Case Menge.Spalten(I).Typ
                             Case eSpaltentyp.Ganzzahl : P.B(4) : P.I32(Convert.ToInt32(Wert))
-                            Case eSpaltentyp.GrosseGanzzahl : P.B(8) : P.I64(Convert.ToInt64(Wert))
                             Case eSpaltentyp.Gleitkomma : P.B(8) : P.F64(Convert.ToDouble(Wert))
                             Case eSpaltentyp.Datum
                                 Dim Zeit = Convert.ToDateTime(Wert)
@@ -456,9 +395,5 @@ Public Class clsTdsVerbindung
 
     Private Shared Function IstNull(Wert As Object) As Boolean
         Return Wert Is Nothing OrElse TypeOf Wert Is DBNull
-    End Function
-
-    Private Shared Function Textwert(Wert As Object) As String
-        Return Convert.ToString(Wert, CultureInfo.InvariantCulture)
     End Function
 End Class

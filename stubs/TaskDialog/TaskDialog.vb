@@ -55,7 +55,7 @@ Namespace System.Windows.Forms
     Public Property Caption As String = ""
     Public Property Heading As String = ""
     Public Property Text As String = ""
-    ' Symbol und Größenanpassung werden angenommen; die Größe folgt immer dem Inhalt.
+    ' Das Symbol steht links neben der Hauptanweisung. Die Größe folgt immer dem Inhalt.
     Public Property Icon As TaskDialogIcon
     Public Property SizeToContent As Boolean
     Public ReadOnly Property Buttons As New List(Of TaskDialogButton)
@@ -100,17 +100,31 @@ Namespace System.Windows.Forms
                                          TextRenderer.MeasureText(Seite.Text, Fenster.Font).Width) + 8
         Breite = Math.Min(MaxBreite, Math.Max(MinBreite, Breite))
 
+        'Das Systemsymbol links oben; Text und Schaltflächen rücken daneben ein.
+        Dim Symbol As Icon = Nothing
+        Select Case Seite.Icon
+          Case TaskDialogIcon.Error : Symbol = SystemIcons.Error
+          Case TaskDialogIcon.Warning : Symbol = SystemIcons.Warning
+          Case TaskDialogIcon.Information : Symbol = SystemIcons.Information
+        End Select
+        Dim Einzug As Integer = Rand
+        If Symbol IsNot Nothing Then
+          Einzug += Symbol.Width + Rand
+          AddHandler Fenster.Paint, Sub(sender, e) e.Graphics.DrawIcon(Symbol, Rand, Rand)
+        End If
+
         Dim Oben As Integer = Rand
         For Each Teil In {New With {.Text = Seite.Heading, .Schrift = Fett},
                           New With {.Text = Seite.Text, .Schrift = Fenster.Font}}
           If Teil.Text = "" Then Continue For
           Dim Hoehe As Integer = TextRenderer.MeasureText(Teil.Text, Teil.Schrift, New Size(Breite, 0), TextFormatFlags.WordBreak).Height + 4
-          Fenster.Controls.Add(New Label With {.Text = Teil.Text, .Font = Teil.Schrift, .Bounds = New Rectangle(Rand, Oben, Breite, Hoehe)})
+          Fenster.Controls.Add(New Label With {.Text = Teil.Text, .Font = Teil.Schrift, .Bounds = New Rectangle(Einzug, Oben, Breite, Hoehe)})
           Oben += Hoehe + 10
         Next
 
-        'Schaltflächen in ihrer Reihenfolge rechtsbündig unter dem Text.
-        Dim Links As Integer = Rand + Breite - Seite.Buttons.Count * 94 + 6
+        'Schaltflächen in ihrer Reihenfolge rechtsbündig unter Text und Symbol.
+        If Symbol IsNot Nothing Then Oben = Math.Max(Oben, Rand + Symbol.Height + 10)
+        Dim Links As Integer = Einzug + Breite - Seite.Buttons.Count * 94 + 6
         For Each Knopf As TaskDialogButton In Seite.Buttons
           Dim btnKnopf As New Button With {.Text = Knopf.Beschriftung, .Bounds = New Rectangle(Links, Oben + 6, 88, 26)}
           AddHandler btnKnopf.Click, Sub()
@@ -124,7 +138,7 @@ Namespace System.Windows.Forms
           End If
           Links += 94
         Next
-        Fenster.ClientSize = New Size(Breite + 2 * Rand, Oben + 6 + 26 + Rand)
+        Fenster.ClientSize = New Size(Einzug + Breite + Rand, Oben + 6 + 26 + Rand)
 
         'Schließen ohne Schaltfläche (Esc, Titelleiste) nur, wenn Abbrechen erlaubt ist.
         AddHandler Fenster.KeyDown, Sub(sender, e)

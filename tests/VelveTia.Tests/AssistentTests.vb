@@ -1,4 +1,7 @@
-''' <summary>The pages of frmAssistent, driven through its own buttons against the stand-in SQL Server.</summary>
+Imports Microsoft.Win32
+
+''' <summary>The pages of frmAssistent, driven through its own buttons against the stand-in SQL Server,
+''' and the checks of clsImport behind the check page.</summary>
 Public Class AssistentTests
     Implements IDisposable
 
@@ -8,8 +11,8 @@ Public Class AssistentTests
     Private ReadOnly _Paketordner As String = Path.Combine(_Ordner, "Paket")
 
     Public Sub New()
-        Directory.CreateDirectory(_Bilder)
-        File.WriteAllText(Path.Combine(_Bilder, "amsel.jpg"), "Bild")
+        Directory.CreateDirectory(Path.Combine(_Bilder, "2024"))
+        File.WriteAllText(Path.Combine(_Bilder, "2024", "amsel.jpg"), "Bild")
         Environment.SetEnvironmentVariable("PUBLIC", Path.Combine(_Ordner, "Public"))
     End Sub
 
@@ -30,6 +33,12 @@ Public Class AssistentTests
             Assert.Equal("Die Sicherung ist abgeschlossen", T.Form.pageAbschluss.Text)
         End Using
     End Sub
+
+    Private Function PaketLaden() As clsPaket
+        Dim Paket As New clsPaket, Fehler As String = Nothing
+        Assert.True(Paket.Laden(_Paketordner, Fehler), Fehler)
+        Return Paket
+    End Function
 
     ''' <summary>Restore mode up to the conflicts page, with the package of a source instance.</summary>
     Private Function ZuDenKonflikten(Ziel As clsTestInstanz) As clsAssistentTreiber
@@ -153,7 +162,7 @@ Public Class AssistentTests
 
     <Fact>
     Public Sub SicherungEndetMitAbschlussseiteUndProtokoll()
-        Using Instanz As New clsTestInstanz(Datenbanken:={Home}, Bildpfad:=_Bilder)
+        Using Instanz As New clsTestInstanz(Datenbanken:={Home, Verein}, Bildpfad:=_Bilder)
             Using T As New clsAssistentTreiber(Instanz)
                 T.Weiter() : T.Weiter() : T.Weiter()
                 T.Form.btnZielordner.EditValue = _Paketordner
@@ -164,6 +173,19 @@ Public Class AssistentTests
                 Dim Log As String = Assert.Single(Directory.GetFiles(_Paketordner, "Umzug_Sicherung_*.log"))
                 Assert.Contains("Protokoll: " & Log, T.Form.memAbschluss.Text)
                 Assert.Contains("Manifest geschrieben", T.Form.memProtokoll.Text)
+                Assert.Contains("Sicherung abgeschlossen.", File.ReadAllText(Log))
+                Assert.True(File.Exists(Path.Combine(_Paketordner, Home & ".bak")))
+                Assert.True(File.Exists(Path.Combine(_Paketordner, Verein & ".bak")))
+                Assert.Empty(Directory.GetFiles(Path.Combine(Instanz.Ordner, "Backup")))
+                ' Both databases name one pictures folder: it is copied once, with its subfolders.
+                Assert.Equal("Bild", File.ReadAllText(Path.Combine(_Paketordner, "Dokumente", "1", "2024", "amsel.jpg")))
+                Assert.False(Directory.Exists(Path.Combine(_Paketordner, "Dokumente", "2")))
+                Dim Paket As clsPaket = PaketLaden()
+                Assert.Equal({Home, Verein}, Paket.Eintraege.Select(Function(E) E.Name))
+                Assert.Equal({3, 7}, Paket.Eintraege.Select(Function(E) E.AnzahlBeobachtungen))
+                Assert.All(Paket.Eintraege, Sub(E) Assert.Equal(_Bilder, E.PicturePathQuelle))
+                Assert.All(Paket.Eintraege, Sub(E) Assert.Equal("Dokumente\1", E.DokumenteOrdner))
+                Assert.Equal("16.0.1000.6", Paket.SqlServerVersion)
 
                 ' No viewer for .log files exists on this machine, so the wizard says why.
                 T.Klicken(T.Form.btnProtokoll)
@@ -262,8 +284,10 @@ Public Class AssistentTests
 
     <Fact>
     Public Sub PruefungGibtDasEinspielenFrei()
-        Using Ziel As New clsTestInstanz(Datenbanken:={Verein}), T As clsAssistentTreiber = ZuDenKonflikten(Ziel)
-            T.Form.btnDokumenteZiel.EditValue = Path.Combine(_Ordner, "Neu")
+        Dim Dokumente As String = Path.Combine(_Ordner, "Neu")
+        Using Registrierung As New clsRegistrierung, Ziel As New clsTestInstanz(Datenbanken:={Verein}), T As clsAssistentTreiber = ZuDenKonflikten(Ziel)
+            Registry.CurrentUser.CreateSubKey(clsRegistrierung.Settings & "\Actions").SetValue("PicturePath", _Bilder)
+            T.Form.btnDokumenteZiel.EditValue = Dokumente
             T.Weiter("Ja")
             Using Ziel.FremdeVerbindung(Verein)
                 T.Weiter()
@@ -277,7 +301,50 @@ Public Class AssistentTests
             Assert.Contains("[in Ordnung] Sicherung " & Verein, T.Form.memPruefung.Text)
             T.Weiter()
             Assert.Equal("Der Umzug ist abgeschlossen", T.Form.pageAbschluss.Text)
-            Assert.Equal("Bild", File.ReadAllText(Path.Combine(_Ordner, "Neu", "amsel.jpg")))
+            Assert.Contains("Umzug abgeschlossen.", File.ReadAllText(Assert.Single(Directory.GetFiles(_Paketordner, "Umzug_Einspielen_*.log"))))
+            Assert.Single(Directory.GetFiles(Path.Combine(_Paketordner, clsPaket.ErsetztUnterordner), Verein & "_*.bak"))
+            Dim Server As clsSqlServer = Ziel.Server
+            Assert.Equal(3, Server.AnzahlBeobachtungen(Home))
+            Assert.Equal(7, Server.AnzahlBeobachtungen(Verein))
+            Assert.All({Home, Verein}, Sub(Name)
+                                           Assert.Contains(clsSqlServer.DatenbankBenutzer & ";" & clsSqlServer.DatenbankBenutzer & ";db_owner", File.ReadAllText(Path.Combine(Ziel.Ordner, "DATA", Name & ".mdf")))
+                                           Assert.Equal(Dokumente, Server.PicturePathLesen(Name))
+                                       End Sub)
+            Assert.Equal("Bild", File.ReadAllText(Path.Combine(Dokumente, "2024", "amsel.jpg")))
+            Assert.Equal("", clsEinstellungen.PicturePathBenutzer())
+            Using Schluessel As RegistryKey = Registry.CurrentUser.OpenSubKey(clsRegistrierung.Settings)
+                Assert.Equal(Server.Instanz, Schluessel.GetValue("DataBase_ServerName"))
+                Assert.Equal(Home, Schluessel.GetValue("DataBase_InitialCatalog"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PruefungMeldetJedenMangel()
+        Using Quelle As New clsTestInstanz(Datenbanken:={Home, Verein}, Bildpfad:=_Bilder)
+            PaketSichern(Quelle)
+        End Using
+        Dim Paket As clsPaket = PaketLaden(), Dokumente As String = Path.Combine(_Ordner, "Neu")
+        Dim Befund = Function(Befunde As List(Of clsImport.clsBefund), Bezeichnung As String) Befunde.Single(Function(B) B.Bezeichnung = Bezeichnung)
+
+        Using Ziel As New clsTestInstanz("15.0.2000.5", {Verein})
+            Dim Eintraege = New clsImport(Ziel.Server, New clsProtokoll).ZielZustandErmitteln(Paket)
+            Dim Befunde = New clsImport(Ziel.Server("Gast", "gast"), New clsProtokoll).Pruefen(Paket, Eintraege, Dokumente)
+            Assert.False(Befund(Befunde, "Berechtigung").Bestanden)
+            Assert.Contains("älteren SQL-Server-Version", Befund(Befunde, "SQL-Server-Version").Meldung)
+
+            Using Ziel.FremdeVerbindung(Verein)
+                File.WriteAllBytes(Paket.SicherungsPfad(Paket.Eintraege(0)), File.ReadAllBytes(Paket.SicherungsPfad(Paket.Eintraege(0))).Take(100).ToArray())
+                Befunde = New clsImport(Ziel.Server, New clsProtokoll).Pruefen(Paket, Eintraege, Dokumente)
+            End Using
+            Assert.Contains("ANDERER-PC", Befund(Befunde, "Offene Verbindungen").Meldung)
+            Assert.False(Befund(Befunde, "Sicherung " & Home).Bestanden)
+            Assert.True(Befund(Befunde, "Sicherung " & Verein).Bestanden)
+
+            File.Delete(Paket.SicherungsPfad(Paket.Eintraege(1)))
+            Befunde = New clsImport(Ziel.Server, New clsProtokoll).Pruefen(Paket, Eintraege, Dokumente)
+            Assert.Contains(Verein & ".bak", Befund(Befunde, "Vollständigkeit des Pakets").Meldung)
+            Assert.False(Befund(Befunde, "Vollständigkeit des Pakets").Bestanden)
         End Using
     End Sub
 

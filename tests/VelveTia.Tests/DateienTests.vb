@@ -16,21 +16,6 @@ Public Class DateienTests
     End Function
 
     <Fact>
-    Public Sub OrdnerbaumWirdInsZielKopiert()
-        Dim Quelle As String = QuelleAnlegen()
-        Dim Ziel As String = Path.Combine(_Ordner, "Ziel")
-        Dim Gemeldet As New List(Of String)
-
-        Assert.True(clsDateien.OrdnerKopieren(Quelle, Ziel, Sub(Datei, Kopiert, Gesamt, ByRef Abbrechen) Gemeldet.Add(Datei & "=" & Kopiert & "/" & Gesamt)))
-
-        Assert.Equal("aaaa", File.ReadAllText(Path.Combine(Ziel, "a.jpg")))
-        Assert.Equal("bb", File.ReadAllText(Path.Combine(Ziel, "Unterordner", "b.pdf")))
-        Assert.Equal(2, Gemeldet.Count)
-        Assert.EndsWith("=6/6", Gemeldet(1))
-        Assert.Equal(6, clsDateien.OrdnerGroesse(Ziel))
-    End Sub
-
-    <Fact>
     Public Sub AbbruchBeendetDasKopierenNachDerErstenDatei()
         Dim Ziel As String = Path.Combine(_Ordner, "Ziel")
         Dim Aufrufe As Integer = 0

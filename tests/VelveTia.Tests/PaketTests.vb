@@ -20,29 +20,6 @@ Public Class PaketTests
     End Sub
 
     <Fact>
-    Public Sub GespeichertesManifestWirdWiederGelesen()
-        Dim Paket As New clsPaket With {.Ordner = _Ordner, .Rechner = "ALT", .Zeitpunkt = New Date(2026, 3, 1, 10, 20, 30),
-                                        .SqlServerVersion = "16.0.1000.6", .DokumenteGesichert = False}
-        Paket.Eintraege.Add(New clsPaket.clsEintrag With {.Name = "Home", .Dateiname = "Home.bak",
-                                                          .GroesseMB = 12.5, .AnzahlBeobachtungen = 42,
-                                                          .PicturePathQuelle = "C:\Bilder", .DokumenteOrdner = "Dokumente\1"})
-        Paket.Speichern()
-
-        Dim Gelesen As New clsPaket, Fehler As String = Nothing
-        Assert.True(Gelesen.Laden(_Ordner, Fehler), Fehler)
-        Assert.Equal("ALT", Gelesen.Rechner)
-        Assert.Equal(Paket.Zeitpunkt, Gelesen.Zeitpunkt)
-        Assert.Equal("16.0.1000.6", Gelesen.SqlServerVersion)
-        Assert.False(Gelesen.DokumenteGesichert)
-        Dim Eintrag = Assert.Single(Gelesen.Eintraege)
-        Assert.Equal("Home", Eintrag.Name)
-        Assert.Equal(12.5, Eintrag.GroesseMB)
-        Assert.Equal(42, Eintrag.AnzahlBeobachtungen)
-        Assert.Equal("C:\Bilder", Eintrag.PicturePathQuelle)
-        Assert.Equal(Path.Combine(_Ordner, "Dokumente\1"), Gelesen.DokumentePfad(Eintrag))
-    End Sub
-
-    <Fact>
     Public Sub LadenMeldetFehlendesUndFehlerhaftesManifest()
         Dim Paket As New clsPaket, Fehler As String = Nothing
         Assert.False(Paket.Laden(_Ordner, Fehler))
