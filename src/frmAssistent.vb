@@ -130,7 +130,10 @@ Public Class frmAssistent
 
       Using Stream As Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream(Ressource)
         If Stream Is Nothing Then Return Nothing
-        Return Image.FromStream(Stream)
+        'Das Bild braucht seinen Datenstrom, solange es besteht: daher eine eigene Kopie zurückgeben.
+        Using Bild As Image = Image.FromStream(Stream)
+          Return New Bitmap(Bild)
+        End Using
       End Using
     Catch ex As Exception
       Return Nothing
