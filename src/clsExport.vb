@@ -140,7 +140,7 @@ Public Class clsExport
 
                     ' Count grows only after a successful copy, so the folders are numbered
                     ' without gaps: Dokumente\1, Dokumente\2, and so on.
-                    Dim Ordner As String = "Dokumente\" & (Gesichert.Count + 1).ToString()
+                    Dim Ordner As String = clsPaket.DokumenteUnterordner & "\" & (Gesichert.Count + 1).ToString()
                     Dim Ziel As String = Path.Combine(Paketordner, Ordner)
 
                     RaiseEvent Fortschritt("Bilder und Dokumente werden kopiert …", CInt(Schritt / Schritte * 100))

@@ -238,7 +238,7 @@ Public Class clsImport
         Fehlertext = ""
         Try
             ' Replaced databases are kept inside the package folder, in the subfolder Ersetzt.
-            Dim ErsetztOrdner As String = IO.Path.Combine(Paket.Ordner, "Ersetzt")
+            Dim ErsetztOrdner As String = IO.Path.Combine(Paket.Ordner, clsPaket.ErsetztUnterordner)
             If Not IO.Directory.Exists(ErsetztOrdner) Then
                 IO.Directory.CreateDirectory(ErsetztOrdner)
             End If
@@ -342,7 +342,7 @@ Public Class clsImport
         End If
         ' Connects with the database user that BenutzerReparieren set up for each restored
         ' database.
-        clsEinstellungen.VerbindungSchreiben(_Server.Instanz, Vorschlag, "MultiBaseCS_HomeUser", "<DB_PASSWORT>")
+        clsEinstellungen.VerbindungSchreiben(_Server.Instanz, Vorschlag, clsSqlServer.DatenbankBenutzer, "<DB_PASSWORT>")
         _Protokoll.Schreiben("Datenverbindung von MultiBaseCS auf " & Vorschlag & " eingerichtet.")
     End Sub
 
@@ -442,7 +442,7 @@ Public Class clsImport
             If DokumenteZiel.Trim() <> "" Then
                 ' Document space is measured from the package's Dokumente folder, with no
                 ' surcharge.
-                Dim ErforderlicheDokumente As Long = clsDateien.OrdnerGroesse(IO.Path.Combine(Paket.Ordner, "Dokumente"))
+                Dim ErforderlicheDokumente As Long = clsDateien.OrdnerGroesse(IO.Path.Combine(Paket.Ordner, clsPaket.DokumenteUnterordner))
                 Dim FreierDokumenten As Long = clsDateien.FreierSpeicher(DokumenteZiel)
                 If FreierDokumenten >= 0 AndAlso FreierDokumenten < ErforderlicheDokumente Then
                     Return New clsBefund With {.Bezeichnung = "Speicherplatz",

@@ -161,8 +161,8 @@ Public Class frmAssistent
   Private Sub frmAssistent_Load(sender As Object, e As EventArgs) Handles Me.Load
     'Standardeinstellungen.
     rgModus.EditValue = 0
-    txtInstanz.EditValue = "localhost\MultiBaseCS"
-    txtBenutzer.EditValue = "sa"
+    txtInstanz.EditValue = clsSqlServer.StandardInstanz
+    txtBenutzer.EditValue = clsSqlServer.StandardBenutzer
     txtKennwort.EditValue = "multibasecs"
     chkIntegriert.Checked = False
     btnDokumenteZiel.EditValue = clsEinstellungen.PicturePathStandard()
@@ -688,7 +688,7 @@ Public Class frmAssistent
 
     ' Umzugspaket.xml marks a folder as holding a package. Its presence is the only sign of an
     ' earlier backup checked here.
-    If File.Exists(Path.Combine(Zielordner, "Umzugspaket.xml")) AndAlso
+    If File.Exists(Path.Combine(Zielordner, clsPaket.ManifestDateiname)) AndAlso
        clsTaskMeldung.Zeige(
          Nothing,
          "Vorhandene Sicherung überschreiben?",
@@ -823,7 +823,7 @@ Public Class frmAssistent
 
     ' Without the package file the previous package is discarded. This way PaketordnerPruefen
     ' cannot pass on data from a folder that is no longer selected.
-    If Zielpfad <> "" AndAlso File.Exists(Path.Combine(Zielpfad, "Umzugspaket.xml")) Then
+    If Zielpfad <> "" AndAlso File.Exists(Path.Combine(Zielpfad, clsPaket.ManifestDateiname)) Then
       PaketLesen()
     Else
       _Paket = New clsPaket
