@@ -819,11 +819,11 @@ Public Class frmAssistent
 
   Private Sub btnPaketordner_EditValueChanged(sender As Object, e As EventArgs) Handles btnPaketordner.EditValueChanged
     'Auch eine direkte Pfadeingabe löst das Ereignis aus.
-    Dim Zielpfad As String = FeldText(btnPaketordner)
+    Dim Paketordner As String = FeldText(btnPaketordner)
 
     ' Without the package file the previous package is discarded. This way PaketordnerPruefen
     ' cannot pass on data from a folder that is no longer selected.
-    If Zielpfad <> "" AndAlso File.Exists(Path.Combine(Zielpfad, clsPaket.ManifestDateiname)) Then
+    If Paketordner <> "" AndAlso File.Exists(Path.Combine(Paketordner, clsPaket.ManifestDateiname)) Then
       PaketLesen()
     Else
       _Paket = New clsPaket
@@ -931,13 +931,13 @@ Public Class frmAssistent
     Dim Ersetzungen As New List(Of String)
     Dim Anzahl As Integer = 0
     For i As Integer = 0 To Me.clbZiel.ItemCount - 1
-      Dim Eintrag As clsImport.clsZielEintrag = DirectCast(Me.clbZiel.GetItemValue(i), clsImport.clsZielEintrag)
+      Dim Ziel As clsImport.clsZielEintrag = DirectCast(Me.clbZiel.GetItemValue(i), clsImport.clsZielEintrag)
       ' The flag is written for every entry before any check, so it also stays set when the
       ' confirmation below is declined.
-      Eintrag.Einspielen = Me.clbZiel.GetItemChecked(i)
-      If Eintrag.Einspielen Then
+      Ziel.Einspielen = Me.clbZiel.GetItemChecked(i)
+      If Ziel.Einspielen Then
         Anzahl += 1
-        If Eintrag.Vorhanden Then Ersetzungen.Add(Eintrag.Eintrag.Name)
+        If Ziel.Vorhanden Then Ersetzungen.Add(Ziel.Eintrag.Name)
       End If
     Next
 
@@ -1060,7 +1060,7 @@ Public Class frmAssistent
   ''' </summary>
   Private Sub VorgangStarten()
 
-    Dim Zielpfad As String = ""
+    Dim Fehlertext As String = ""
 
     _VorgangLaeuft = True
     _Erfolgreich = False
@@ -1084,9 +1084,9 @@ Public Class frmAssistent
 
         _Export = New clsExport(_Server, _Protokoll)
         AddHandler _Export.Fortschritt, AddressOf FortschrittAnzeigen
-        ' Zielpfad is filled by the run. If an exception occurs, it is replaced by the error text
-        ' that AbschlussAnzeigen shows.
-        _Erfolgreich = _Export.Ausfuehren(AusgewaehlteDatenbanken(), Sicherungsordner, DokumenteSichern, Zielpfad)
+        ' The run fills Fehlertext when it fails. If an exception occurs, its message takes the place
+        ' of that text. AbschlussAnzeigen shows it.
+        _Erfolgreich = _Export.Ausfuehren(AusgewaehlteDatenbanken(), Sicherungsordner, DokumenteSichern, Fehlertext)
         RemoveHandler _Export.Fortschritt, AddressOf FortschrittAnzeigen
         ' Clearing the reference means a later close no longer calls Abbrechen on a finished run.
         _Export = Nothing
@@ -1100,7 +1100,7 @@ Public Class frmAssistent
         ' is missing.
         If _Import Is Nothing Then _Import = New clsImport(_Server, _Protokoll)
         AddHandler _Import.Fortschritt, AddressOf FortschrittAnzeigen
-        _Erfolgreich = _Import.Ausfuehren(_Paket, _ZielEintraege, FeldText(btnDokumenteZiel), Zielpfad)
+        _Erfolgreich = _Import.Ausfuehren(_Paket, _ZielEintraege, FeldText(btnDokumenteZiel), Fehlertext)
         RemoveHandler _Import.Fortschritt, AddressOf FortschrittAnzeigen
         _Import = Nothing
 
@@ -1109,14 +1109,14 @@ Public Class frmAssistent
     Catch ex As Exception
       'Unerwartete Fehler enden hier; ihre Meldung wird als Fehlertext angezeigt.
       _Erfolgreich = False
-      Zielpfad = ex.Message
+      Fehlertext = ex.Message
     Finally
       ' From here on, closing the window no longer asks for confirmation.
       _VorgangLaeuft = False
     End Try
 
     memProtokoll.Text = _Protokoll.Text
-    AbschlussAnzeigen(Zielpfad)
+    AbschlussAnzeigen(Fehlertext)
     pageAusfuehrung.AllowNext = True
     wizard.SelectedPage = Me.pageAbschluss
 
@@ -1239,10 +1239,10 @@ Public Class frmAssistent
       Dialog.Description = Beschreibung
       Dialog.ShowNewFolderButton = True
 
-      Dim Existiert As String = FeldText(Feld)
+      Dim Vorbelegung As String = FeldText(Feld)
       ' The dialog starts in the current folder only if that folder exists. Otherwise it keeps its
       ' default.
-      If Existiert <> "" AndAlso Directory.Exists(Existiert) Then Dialog.SelectedPath = Existiert
+      If Vorbelegung <> "" AndAlso Directory.Exists(Vorbelegung) Then Dialog.SelectedPath = Vorbelegung
 
       ' If the dialog is cancelled, the field stays unchanged and no package is read.
       If Dialog.ShowDialog(Me) <> DialogResult.OK Then Return False
