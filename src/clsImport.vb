@@ -134,7 +134,7 @@ Public Class clsImport
         Dim Eingespielt As New List(Of String)
         Dim Gesamtschritte As Integer
         Dim Schritt As Integer = 0
-        Dim Fortschrittstext As String = ""
+        Dim Schrittfehler As String = ""
         Fehlertext = ""
         ' Resets the flag so that a cancellation from an earlier run does not stop this one.
         _Abbrechen = False
@@ -173,9 +173,9 @@ Public Class clsImport
                                            CInt(Schritt / Gesamtschritte * 100))
                     ' The existing database must be backed up before the restore overwrites it. If
                     ' the backup fails, the whole import stops before this database is touched.
-                    If Not BestandSichern(Paket, Ziel, Fortschrittstext) Then
+                    If Not BestandSichern(Paket, Ziel, Schrittfehler) Then
                         Fehlertext = "Die vorhandene Datenbank """ & Ziel.Eintrag.Name &
-                                     """ konnte nicht gesichert werden: " & Fortschrittstext &
+                                     """ konnte nicht gesichert werden: " & Schrittfehler &
                                      vbCrLf & vbCrLf &
                                      "Der Umzug wurde abgebrochen, damit keine Daten verloren gehen."
                         _Protokoll.Fehler(Fehlertext)
@@ -193,14 +193,14 @@ Public Class clsImport
                 Schritt += 1
                 RaiseEvent Fortschritt("Datenbankbenutzer wird eingerichtet …",
                                        CInt(Schritt / Gesamtschritte * 100))
-                ' Fortschrittstext is reused here to receive the error text of the user setup.
-                If _Server.BenutzerReparieren(Ziel.Eintrag.Name, Fortschrittstext) Then
+                ' Schrittfehler also receives the error text of the user setup.
+                If _Server.BenutzerReparieren(Ziel.Eintrag.Name, Schrittfehler) Then
                     _Protokoll.Schreiben("  Datenbankbenutzer MultiBaseCS_HomeUser eingerichtet.")
                 Else
-                    _Protokoll.Fehler("  Datenbankbenutzer konnte nicht eingerichtet werden: " & Fortschrittstext)
+                    _Protokoll.Fehler("  Datenbankbenutzer konnte nicht eingerichtet werden: " & Schrittfehler)
                     Fehlertext = "Die Datenbank """ & Ziel.Eintrag.Name &
                                  """ wurde wiederhergestellt, aber der Datenbankbenutzer konnte nicht " &
-                                 "eingerichtet werden: " & Fortschrittstext
+                                 "eingerichtet werden: " & Schrittfehler
                     Return False
                 End If
                 ' Only databases whose user was set up successfully are added. The order of this
@@ -215,8 +215,8 @@ Public Class clsImport
             Next Ziel
             ' Documents are copied only after all restores, because the new document path is
             ' written into the restored databases.
-            If Not DokumenteUebertragen(Paket, ZielEintraege, DokumenteQuellen, DokumenteZiel, Fortschrittstext) Then
-                Fehlertext = Fortschrittstext
+            If Not DokumenteUebertragen(Paket, ZielEintraege, DokumenteQuellen, DokumenteZiel, Schrittfehler) Then
+                Fehlertext = Schrittfehler
                 Return False
             End If
             RaiseEvent Fortschritt("Datenverbindung wird eingerichtet …", 100)
@@ -443,14 +443,14 @@ Public Class clsImport
                 ' Document space is measured from the package's Dokumente folder, with no
                 ' surcharge.
                 Dim ErforderlicheDokumente As Long = clsDateien.OrdnerGroesse(IO.Path.Combine(Paket.Ordner, clsPaket.DokumenteUnterordner))
-                Dim FreierDokumenten As Long = clsDateien.FreierSpeicher(DokumenteZiel)
-                If FreierDokumenten >= 0 AndAlso FreierDokumenten < ErforderlicheDokumente Then
+                Dim FreierSpeicherDokumente As Long = clsDateien.FreierSpeicher(DokumenteZiel)
+                If FreierSpeicherDokumente >= 0 AndAlso FreierSpeicherDokumente < ErforderlicheDokumente Then
                     Return New clsBefund With {.Bezeichnung = "Speicherplatz",
                                                .Bestanden = False,
                                                .Meldung = "Für die Bilder und Dokumente werden " &
                                                           clsDateien.GroesseFormatieren(ErforderlicheDokumente) &
                                                           " benötigt, am Zielort sind aber nur " &
-                                                          clsDateien.GroesseFormatieren(FreierDokumenten) &
+                                                          clsDateien.GroesseFormatieren(FreierSpeicherDokumente) &
                                                           " frei."}
                 End If
             End If

@@ -434,7 +434,7 @@ Public Class clsSqlServer
     Dim Text As String
     Dim Dateien As List(Of KeyValuePair(Of String, String))
     Dim Verschiebungen As New List(Of String)
-    Dim DatenDateiNummer As Integer = 0
+    Dim DateiNummer As Integer = 0
     ' Checked before the restore, because after a failed RESTORE the database may be in another
     ' state.
     Dim DatenbankVorhanden As Boolean = Me.DatenbankVorhanden(Datenbank)
@@ -453,17 +453,17 @@ Public Class clsSqlServer
           ' The counter counts every file, log files included, so no two files get the same name.
           ' For the order D, L the names are "X.mdf" and "X_1_log.ldf"; for D, D, L they are
           ' "X.mdf", "X_1.ndf" and "X_2_log.ldf".
-          Neuname = Datenbank & If(DatenDateiNummer = 0, "", "_" & DatenDateiNummer.ToString) & "_log.ldf"
+          Neuname = Datenbank & If(DateiNummer = 0, "", "_" & DateiNummer.ToString) & "_log.ldf"
         Else
-          Neuname = If(DatenDateiNummer = 0,
-                       Datenbank & ".mdf", Datenbank & "_" & DatenDateiNummer.ToString & ".ndf")
+          Neuname = If(DateiNummer = 0,
+                       Datenbank & ".mdf", Datenbank & "_" & DateiNummer.ToString & ".ndf")
         End If
 
         ' MOVE takes no parameters, so the logical name and the target path are placed in string
         ' literals with single quotes doubled.
         Verschiebungen.Add("MOVE '" & Datei.Key.Replace("'", "''") & "' TO '" &
           IO.Path.Combine(DatenVerzeichnis, Neuname).Replace("'", "''") & "'")
-        DatenDateiNummer += 1
+        DateiNummer += 1
       Next
 
       Using Verbindung = Verbinden("master")

@@ -30,32 +30,32 @@ Friend NotInheritable Class clsTaskMeldung
             Dialog.SizeToContent = True
 
             ' Schaltflächen entsprechend der MessageBoxButtons-Kombination aufbauen
-            Dim Ergebnisse As New List(Of TaskDialogButton)
+            Dim DialogSchaltflaechen As New List(Of TaskDialogButton)
             Select Case Schaltflaechen
                 Case MessageBoxButtons.YesNoCancel
-                    Ergebnisse.AddRange(New TaskDialogButton() {TaskDialogButton.Yes, TaskDialogButton.No, TaskDialogButton.Cancel})
+                    DialogSchaltflaechen.AddRange(New TaskDialogButton() {TaskDialogButton.Yes, TaskDialogButton.No, TaskDialogButton.Cancel})
                 Case MessageBoxButtons.YesNo
-                    Ergebnisse.AddRange(New TaskDialogButton() {TaskDialogButton.Yes, TaskDialogButton.No})
+                    DialogSchaltflaechen.AddRange(New TaskDialogButton() {TaskDialogButton.Yes, TaskDialogButton.No})
                 Case MessageBoxButtons.OKCancel
-                    Ergebnisse.AddRange(New TaskDialogButton() {TaskDialogButton.OK, TaskDialogButton.Cancel})
+                    DialogSchaltflaechen.AddRange(New TaskDialogButton() {TaskDialogButton.OK, TaskDialogButton.Cancel})
                 Case MessageBoxButtons.RetryCancel
-                    Ergebnisse.AddRange(New TaskDialogButton() {TaskDialogButton.Retry, TaskDialogButton.Cancel})
+                    DialogSchaltflaechen.AddRange(New TaskDialogButton() {TaskDialogButton.Retry, TaskDialogButton.Cancel})
                 Case MessageBoxButtons.AbortRetryIgnore
-                    Ergebnisse.AddRange(New TaskDialogButton() {TaskDialogButton.Abort, TaskDialogButton.Retry, TaskDialogButton.Ignore})
+                    DialogSchaltflaechen.AddRange(New TaskDialogButton() {TaskDialogButton.Abort, TaskDialogButton.Retry, TaskDialogButton.Ignore})
                 ' OK and every combination not listed above get a single OK button.
                 Case Else
-                    Ergebnisse.Add(TaskDialogButton.OK)
+                    DialogSchaltflaechen.Add(TaskDialogButton.OK)
             End Select
-            For Each Schaltflaeche As TaskDialogButton In Ergebnisse
+            For Each Schaltflaeche As TaskDialogButton In DialogSchaltflaechen
                 Dialog.Buttons.Add(Schaltflaeche)
             Next
 
             ' Vorgabe-Schaltfläche aus dem .NET-DefaultButton-Enum ableiten
             Dim Vorgabeindex As Integer = CInt(Vorgabe) \ &H100
-            If Vorgabeindex < Ergebnisse.Count Then Dialog.DefaultButton = Ergebnisse(Vorgabeindex)
+            If Vorgabeindex < DialogSchaltflaechen.Count Then Dialog.DefaultButton = DialogSchaltflaechen(Vorgabeindex)
 
             ' Abbrechen ist nur dann sinnvoll, wenn die Schaltflächenmenge es vorsieht
-            Dialog.AllowCancel = Schaltflaechen = MessageBoxButtons.OK OrElse Ergebnisse.Contains(TaskDialogButton.Cancel)
+            Dialog.AllowCancel = Schaltflaechen = MessageBoxButtons.OK OrElse DialogSchaltflaechen.Contains(TaskDialogButton.Cancel)
 
             Dim Ergebnis As TaskDialogButton
             If Wirt Is Nothing Then

@@ -70,13 +70,13 @@ Public Class clsVersion
 		If Not File.Exists(Pfad) Then Return ""
 
 		For Each Zeile In File.ReadAllLines(Pfad)
-			Dim Kleingeschrieben = Zeile.Trim()
+			Dim Eintrag = Zeile.Trim()
 
 			' A later matching line overwrites an earlier value.
-			If Kleingeschrieben.StartsWith("AssemblyVersion", StringComparison.OrdinalIgnoreCase) AndAlso Kleingeschrieben.Contains("=") Then
-				Assembly = Kleingeschrieben.Substring(Kleingeschrieben.IndexOf("="c) + 1).Trim()
-			ElseIf Kleingeschrieben.StartsWith("Build", StringComparison.OrdinalIgnoreCase) AndAlso Kleingeschrieben.Contains("=") Then
-				Build = Kleingeschrieben.Substring(Kleingeschrieben.IndexOf("="c) + 1).Trim()
+			If Eintrag.StartsWith("AssemblyVersion", StringComparison.OrdinalIgnoreCase) AndAlso Eintrag.Contains("=") Then
+				Assembly = Eintrag.Substring(Eintrag.IndexOf("="c) + 1).Trim()
+			ElseIf Eintrag.StartsWith("Build", StringComparison.OrdinalIgnoreCase) AndAlso Eintrag.Contains("=") Then
+				Build = Eintrag.Substring(Eintrag.IndexOf("="c) + 1).Trim()
 			End If
 		Next
 
