@@ -506,7 +506,7 @@ Public Class frmAssistent
 
     Catch Ex As Exception
       Hinweis("Datenbanken nicht gelesen",
-                    "Die Datenbanken konnten nicht gelesen werden: " + Ex.Message)
+                    "Die Datenbanken konnten nicht gelesen werden: " & Ex.Message)
     Finally
       Cursor = Cursors.Default
     End Try
